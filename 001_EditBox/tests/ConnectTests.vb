@@ -59,6 +59,12 @@ Public Class ConnectTests
         Return captions
     End Function
 
+    Private Sub AssertOpensTheEditBox(ByVal button As ToolStripItem)
+        Assert.Equal("", Answered(AddressOf button.PerformClick))
+        Assert.True(EditBox().Visible)
+        Assert.True(Helper.ApplicationOpen)
+    End Sub
+
     Private Sub AssertOutput(ByVal present As Boolean)
         Assert.Equal(present, File.Exists(Helper.DocFilePath))
         Assert.Equal(present, File.Exists(draftPath))
@@ -73,16 +79,12 @@ Public Class ConnectTests
 
     <Fact>
     Public Sub Job2_MenuBarButtonOpensTheEditBox()
-        Assert.Equal("", Answered(AddressOf MenuButton().PerformClick))
-        Assert.True(EditBox().Visible)
-        Assert.True(Helper.ApplicationOpen)
+        AssertOpensTheEditBox(MenuButton())
     End Sub
 
     <Fact>
     Public Sub Job3_RibbonButtonOpensTheEditBox()
-        Assert.Equal("", Answered(AddressOf RibbonButton().PerformClick))
-        Assert.True(EditBox().Visible)
-        Assert.True(Helper.ApplicationOpen)
+        AssertOpensTheEditBox(RibbonButton())
     End Sub
 
     <Fact>
