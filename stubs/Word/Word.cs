@@ -59,7 +59,7 @@ namespace Microsoft.Office.Core
         public string DescriptionText { get; set; }
         public MsoButtonStyle Style { get; set; }
 
-        public void Delete(object Temporary = null) => Parent.Remove(this);
+        public void Delete(object Temporary) => Parent.Remove(this);
     }
 
     public class CommandBarControls
@@ -68,7 +68,7 @@ namespace Microsoft.Office.Core
 
         public int Count => Strip.Items.Count;
 
-        public CommandBarButton Add(object Type = null, object Id = null, object Parameter = null, object Before = null, object Temporary = null)
+        public CommandBarButton Add(object Type, object Id, object Parameter, object Before, object Temporary)
         {
             var button = new CommandBarButton { Parent = this };
             Strip.Items.Add(button.Item);
@@ -86,7 +86,7 @@ namespace Microsoft.Office.Core
     {
         public CommandBarControls Controls { get; } = new CommandBarControls();
 
-        public CommandBarButton FindControl(object Type = null, object Id = null, object Tag = null, object Visible = null, object Recursive = null) =>
+        public CommandBarButton FindControl(object Type, object Id, object Tag, object Visible, object Recursive) =>
             Controls.Find(Tag, Visible);
     }
 
