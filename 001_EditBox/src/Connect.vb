@@ -30,7 +30,7 @@ Partial Public Class Connect
     
     Public applicationObject As Microsoft.Office.Interop.Word.Application
     Private addInInstance As Object
-    Private WithEvents objSubXLBudgetr As Microsoft.Office.Core.CommandBarButton
+    Private WithEvents editorButton As Microsoft.Office.Core.CommandBarButton
     
     ''' <summary>
     ''' Required by IDTExtensibility2; nothing is done on these events.
@@ -69,8 +69,8 @@ Partial Public Class Connect
             ' A name containing ".doc" also covers ".docx" and ".docm".
             If doc.Name.ToLower().Contains(".doc") = True Or doc.Name.ToLower().Contains(".docx") = True Then
                 Dim commandBars As Microsoft.Office.Core.CommandBars = applicationObject.CommandBars
-                objSubXLBudgetr = commandBars.FindControl(, , buttonTag)
-                If objSubXLBudgetr Is Nothing Then
+                editorButton = commandBars.FindControl(, , buttonTag)
+                If editorButton Is Nothing Then
 
                 End If
             End If
@@ -81,7 +81,7 @@ Partial Public Class Connect
     End Sub
 
 
-    Private Sub objSubClick(ByVal ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles objSubXLBudgetr.Click
+    Private Sub editorButton_Click(ByVal ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles editorButton.Click
         Try
 
             Dim strfilepath = applicationObject.ActiveDocument.FullName()
@@ -99,7 +99,7 @@ Partial Public Class Connect
                                                          "Analysis Output", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
                 Else
-                    Helper.WriteLog("objSubXLBudgetr_Click Started")
+                    Helper.WriteLog("editorButton_Click Started")
                     Helper.WriteLog("before check for usage output")
                     Helper.WriteLog("file is: " & Helper.DocFilePath)
 
@@ -192,16 +192,16 @@ Partial Public Class Connect
                 Helper.WriteLog("Create Menu bar and sub control")
                 ' The last argument makes the control temporary, so it is not kept with the menu
                 ' bar after Word closes. Assigning it to the WithEvents field wires its Click to
-                ' objSubClick.
-                objSubXLBudgetr = commandBars.ActiveMenuBar.Controls.Add(MsoControlType.msoControlButton, System.Type.Missing, System.Type.Missing, System.Type.Missing, True)
-                objSubXLBudgetr.Visible = True
-                objSubXLBudgetr.TooltipText = "Edit Text Using Editor Analysis Output."
-                objSubXLBudgetr.Caption = "Editor"
+                ' editorButton_Click.
+                editorButton = commandBars.ActiveMenuBar.Controls.Add(MsoControlType.msoControlButton, System.Type.Missing, System.Type.Missing, System.Type.Missing, True)
+                editorButton.Visible = True
+                editorButton.TooltipText = "Edit Text Using Editor Analysis Output."
+                editorButton.Caption = "Editor"
 
                 ' RemoveButton and DocOpen locate the button by this tag.
-                objSubXLBudgetr.Tag = buttonTag
-                objSubXLBudgetr.DescriptionText = "Edit"
-                objSubXLBudgetr.Style = MsoButtonStyle.msoButtonCaption
+                editorButton.Tag = buttonTag
+                editorButton.DescriptionText = "Edit"
+                editorButton.Style = MsoButtonStyle.msoButtonCaption
             
             Helper.WriteLog("Add handler")
 
@@ -271,7 +271,7 @@ Partial Public Class Connect
     Public Sub btnTestClick(ByVal control As IRibbonControl)
     End Sub
     ''' <summary>
-    ''' Ribbon counterpart of objSubClick, with the same checks, messages and cleanup. Changes to
+    ''' Ribbon counterpart of editorButton_Click, with the same checks, messages and cleanup. Changes to
     ''' one should be mirrored in the other.
     ''' </summary>
     Public Sub btnEditorClick(ByVal control As IRibbonControl)
@@ -290,7 +290,7 @@ Partial Public Class Connect
                                                          "Analysis Output", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
                 Else
-                    Helper.WriteLog("objSubXLBudgetr_Click Started")
+                    Helper.WriteLog("editorButton_Click Started")
                     Helper.WriteLog("before check for usage output")
                     Helper.WriteLog("file is: " & Helper.DocFilePath)
 

@@ -134,7 +134,7 @@ Public Class ConnectTests
         Assert.Equal("", Answered(AddressOf MenuButton().PerformClick))
         Dim log = File.ReadAllText(Path.GetTempPath() & "EditBox_Log.txt")
         Assert.Matches("(?m)^\d{4}-\d\d-\d\d \d\d:\d\d:\d\d  OnConnection started\.", log)
-        Assert.Contains("objSubXLBudgetr_Click Started", log)
+        Assert.Contains("editorButton_Click Started", log)
         Assert.Contains("Reading analysis output.", log)
     End Sub
 
