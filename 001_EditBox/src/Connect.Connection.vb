@@ -7,7 +7,7 @@ Partial Public Class Connect
     Public Sub OnConnection(ByVal application As Object, ByVal connectMode As Extensibility.ext_ConnectMode, ByVal addInInst As Object, ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnConnection
         Helper.WriteLog("OnConnection started.")
         applicationObject = application
-        Helper.xlApp = applicationObject
+        Helper.wordApp = applicationObject
         addInInstance = addInInst
         If IsInit = False Then
             AddHandler applicationObject.DocumentOpen, AddressOf DocOpen

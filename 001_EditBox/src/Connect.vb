@@ -124,7 +124,7 @@ Partial Public Class Connect
 
                         ' FindWindow needs an exact match on both class "OpusApp" and this
                         ' caption. If Word's title bar reads differently, no window is found.
-                        windowname = Helper.xlApp.ActiveWindow.Caption & " - Microsoft Word"
+                        windowname = Helper.wordApp.ActiveWindow.Caption & " - Microsoft Word"
                         HandWord = FindWindow(classname, windowname)
 
                         Dim nw = System.Windows.Forms.NativeWindow.FromHandle(HandWord)
@@ -305,7 +305,7 @@ Partial Public Class Connect
                         Dim classname As String = "OpusApp"
                         Dim windowname As String
 
-                        windowname = Helper.xlApp.ActiveWindow.Caption & " - Microsoft Word"
+                        windowname = Helper.wordApp.ActiveWindow.Caption & " - Microsoft Word"
                         HandWord = FindWindow(classname, windowname)
 
                         Dim nw = System.Windows.Forms.NativeWindow.FromHandle(HandWord)

@@ -4,7 +4,7 @@
 Public Module Helper
 
     ''' <summary>Word's application object, kept by Connect.OnConnection.</summary>
-    Public xlApp As Word.Application
+    Public wordApp As Word.Application
 
     ''' <summary>Editor's usage output; its draft output, "DRAFT Output.txt", lies beside it.</summary>
     Public DocFilePath As String = Path.GetTempPath() & "USAGE Output.txt"

@@ -51,7 +51,7 @@ Public Class frmEditBox
 
     ''' <summary>The current entry's passage in Word's document, or Nothing when it is no longer there.</summary>
     Private Function FindPassage() As Word.Range
-        Dim found As Word.Range = Helper.xlApp.ActiveDocument.Content
+        Dim found As Word.Range = Helper.wordApp.ActiveDocument.Content
         If found.Find.Execute(comments(current).LinkLabelsText) Then Return found
         Return Nothing
     End Function
