@@ -82,12 +82,12 @@ namespace CheckOfficeBitness
             try
             {
                 Console.WriteLine("1");
-                RegistryKey LAMPPath = Registry.LocalMachine.OpenSubKey("Software", true);
+                RegistryKey registryKey = Registry.LocalMachine.OpenSubKey("Software", true);
                 Console.WriteLine("2");
-                LAMPPath.CreateSubKey("EditBoxSetup");
-                LAMPPath = LAMPPath.OpenSubKey("EditBoxSetup", true);
+                registryKey.CreateSubKey("EditBoxSetup");
+                registryKey = registryKey.OpenSubKey("EditBoxSetup", true);
                 Console.WriteLine("3");
-                LAMPPath.SetValue("WordBitness", Value);
+                registryKey.SetValue("WordBitness", Value);
                 Console.WriteLine("4");
                 return true;
             }
