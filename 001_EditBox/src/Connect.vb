@@ -130,7 +130,6 @@ Partial Public Class Connect
                         Dim nw = System.Windows.Forms.NativeWindow.FromHandle(HandWord)
 
                         Helper.WriteLog("showing form now...")
-                        nw = System.Windows.Forms.NativeWindow.FromHandle(HandWord)
                         ' Show with an owner is modeless: the form stays above Word while this
                         ' handler returns at once.
                         objfrmEditBox.Show(nw)
@@ -311,7 +310,6 @@ Partial Public Class Connect
                         Dim nw = System.Windows.Forms.NativeWindow.FromHandle(HandWord)
 
                         Helper.WriteLog("showing form now...")
-                        nw = System.Windows.Forms.NativeWindow.FromHandle(HandWord)
                         objfrmEditBox.Show(nw)
 
                     Else

@@ -3,7 +3,6 @@
 ''' stay Nothing until set.
 ''' </summary>
 Public Class cls_PreviousComment
-    Inherits System.Object
 
     Private _usage As String
     Private _usageComment As String
@@ -33,9 +32,5 @@ Public Class cls_PreviousComment
             _usage = value
         End Set
     End Property
-
-    Public Sub New()
-
-    End Sub
 
 End Class
