@@ -71,24 +71,24 @@ Public Class ConnectTests
     End Sub
 
     <Fact>
-    Public Sub Job1_LoadingPutsOneEditorButtonOnTheMenuBarAndOneOnTheRibbon()
+    Public Sub LoadingPutsOneEditorButtonOnTheMenuBarAndOneOnTheRibbon()
         Assert.Equal("Editor", word.CommandBars.FindControl(, , "EditBoxUsageButton").Caption)
         Assert.Single(EditorButtons().OfType(Of ToolStripMenuItem)())
         Assert.True(RibbonButton().Enabled)
     End Sub
 
     <Fact>
-    Public Sub Job2_MenuBarButtonOpensTheEditBox()
+    Public Sub MenuBarButtonOpensTheEditBox()
         AssertOpensTheEditBox(MenuButton())
     End Sub
 
     <Fact>
-    Public Sub Job3_RibbonButtonOpensTheEditBox()
+    Public Sub RibbonButtonOpensTheEditBox()
         AssertOpensTheEditBox(RibbonButton())
     End Sub
 
     <Fact>
-    Public Sub Job4_EditBoxStepsThroughTheOutputAndEditsTheDocument()
+    Public Sub EditBoxStepsThroughTheOutputAndEditsTheDocument()
         Assert.Equal("", Answered(AddressOf MenuButton().PerformClick))
         Dim box = EditBox()
         Assert.Equal("in order to", box.lblUsage.Text)
@@ -115,7 +115,7 @@ Public Class ConnectTests
     End Sub
 
     <Fact>
-    Public Sub Job5_ClosingTheDocumentAfterTheEndRemovesTheOutput()
+    Public Sub ClosingTheDocumentAfterTheEndRemovesTheOutput()
         Helper.EndOfFile = True
         word.Quit()
         AssertOutput(False)
@@ -123,14 +123,14 @@ Public Class ConnectTests
     End Sub
 
     <Fact>
-    Public Sub Job6_ShuttingDownAfterEditsRemovesTheOutput()
+    Public Sub ShuttingDownAfterEditsRemovesTheOutput()
         Helper.Counter = 1
         word.Quit()
         AssertOutput(False)
     End Sub
 
     <Fact>
-    Public Sub Job7_EveryStepIsLogged()
+    Public Sub EveryStepIsLogged()
         Assert.Equal("", Answered(AddressOf MenuButton().PerformClick))
         Dim log = File.ReadAllText(Path.GetTempPath() & "EditBox_Log.txt")
         Assert.Matches("(?m)^\d{4}-\d\d-\d\d \d\d:\d\d:\d\d  OnConnection started\.", log)
